@@ -1,0 +1,97 @@
+' Stand-in for Microsoft Excel's interop assembly (namespace Microsoft.Office.Interop.Excel, the project's
+' root namespace): there is no Excel and no COM here, so it reads and writes .xlsx/.xlsm workbooks through
+' ClosedXML. It holds only the members that excel_write calls.
+
+Public Class Application
+    Public Property AlertBeforeOverwriting As Boolean
+    Public Property Visible As Boolean
+    Public Property DefaultFilePath As String = ""
+    Public ReadOnly Property Workbooks As New Workbooks(Me)
+
+    Public Sub Quit()
+    End Sub
+End Class
+
+Public Class Workbooks
+    Private ReadOnly app As Application
+    Private added As Integer
+
+    Friend Sub New(ByVal app As Application)
+        Me.app = app
+    End Sub
+
+    ' Opens the template as a new, unsaved workbook, named as Excel names one: the template's name and a number.
+    Public Function Add(ByVal Template As Object) As Workbook
+        added += 1
+        Return New Workbook(app, CStr(Template), Path.GetFileNameWithoutExtension(CStr(Template)) & added)
+    End Function
+End Class
+
+Public Class Workbook
+    Private ReadOnly app As Application
+    Private ReadOnly book As XLWorkbook
+    Private ReadOnly extension As String
+    Public ReadOnly Property Sheets As Sheets
+    Public ReadOnly Property Saved As Boolean
+    Public ReadOnly Property FullName As String
+
+    Friend Sub New(ByVal app As Application, ByVal template As String, ByVal name As String)
+        Me.app = app
+        book = New XLWorkbook(template)
+        extension = Path.GetExtension(template)
+        _Sheets = New Sheets(book)
+        _FullName = name
+    End Sub
+
+    ' A workbook that was never saved goes into DefaultFilePath under its name.
+    Public Sub Save()
+        Dim target As String = Path.Combine(app.DefaultFilePath, Path.GetFileNameWithoutExtension(FullName) & extension)
+        book.SaveAs(target)
+        _FullName = target
+        _Saved = True
+    End Sub
+
+    Public Sub Close()
+        book.Dispose()
+    End Sub
+End Class
+
+Public Class Sheets
+    Private ReadOnly book As XLWorkbook
+
+    Friend Sub New(ByVal book As XLWorkbook)
+        Me.book = book
+    End Sub
+
+    Public Function Item(ByVal Index As Object) As Object
+        Return New Worksheet(book.Worksheet(CInt(Index)))
+    End Function
+End Class
+
+Public Class Worksheet
+    Public ReadOnly Property Cells As Range
+
+    Friend Sub New(ByVal sheet As IXLWorksheet)
+        _Cells = New Range(sheet)
+    End Sub
+End Class
+
+Public Class Range
+    Private ReadOnly sheet As IXLWorksheet
+
+    Friend Sub New(ByVal sheet As IXLWorksheet)
+        Me.sheet = sheet
+    End Sub
+
+    ' As in a cell typed into Excel, text that reads as a number is stored as one.
+    Public WriteOnly Property Item(ByVal RowIndex As Object, ByVal ColumnIndex As Object) As Object
+        Set(ByVal value As Object)
+            Dim number As Double
+            If Double.TryParse(CStr(value), number) Then
+                sheet.Cell(CInt(RowIndex), CInt(ColumnIndex)).Value = number
+            Else
+                sheet.Cell(CInt(RowIndex), CInt(ColumnIndex)).Value = CStr(value)
+            End If
+        End Set
+    End Property
+End Class
