@@ -30,6 +30,7 @@ End Class
 Public Class Workbook
     Private ReadOnly app As Application
     Private ReadOnly book As XLWorkbook
+    Private ReadOnly name As String
     Private ReadOnly extension As String
     Public ReadOnly Property Sheets As Sheets
     Public ReadOnly Property Saved As Boolean
@@ -40,12 +41,13 @@ Public Class Workbook
         book = New XLWorkbook(template)
         extension = Path.GetExtension(template)
         _Sheets = New Sheets(book)
+        Me.name = name
         _FullName = name
     End Sub
 
     ' A workbook that was never saved goes into DefaultFilePath under its name.
     Public Sub Save()
-        Dim target As String = Path.Combine(app.DefaultFilePath, Path.GetFileNameWithoutExtension(FullName) & extension)
+        Dim target As String = Path.Combine(app.DefaultFilePath, name & extension)
         book.SaveAs(target)
         _FullName = target
         _Saved = True
@@ -87,7 +89,7 @@ Public Class Range
     Public WriteOnly Property Item(ByVal RowIndex As Object, ByVal ColumnIndex As Object) As Object
         Set(ByVal value As Object)
             Dim number As Double
-            If Double.TryParse(CStr(value), number) Then
+            If Double.TryParse(CStr(value), Globalization.NumberStyles.Float, Nothing, number) Then
                 sheet.Cell(CInt(RowIndex), CInt(ColumnIndex)).Value = number
             Else
                 sheet.Cell(CInt(RowIndex), CInt(ColumnIndex)).Value = CStr(value)
