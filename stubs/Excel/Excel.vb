@@ -88,11 +88,12 @@ Public Class Range
     ' As in a cell typed into Excel, text that reads as a number is stored as one.
     Public WriteOnly Property Item(ByVal RowIndex As Object, ByVal ColumnIndex As Object) As Object
         Set(ByVal value As Object)
+            Dim cell As IXLCell = sheet.Cell(CInt(RowIndex), CInt(ColumnIndex))
             Dim number As Double
             If Double.TryParse(CStr(value), Globalization.NumberStyles.Float, Nothing, number) Then
-                sheet.Cell(CInt(RowIndex), CInt(ColumnIndex)).Value = number
+                cell.Value = number
             Else
-                sheet.Cell(CInt(RowIndex), CInt(ColumnIndex)).Value = CStr(value)
+                cell.Value = CStr(value)
             End If
         End Set
     End Property
