@@ -52,23 +52,22 @@ Public Class write_excel_cell
         End If
 
         'Write Changes
-        xlApp = New Excel.Application
-        xlApp.AlertBeforeOverwriting = False
-        xlApp.Visible = False
-        ' Add opens a new workbook that uses the file as a template, so Save writes a different
-        ' file, which is then moved over the original.
-        workbook = xlApp.Workbooks.Add(filename)
-        worksheet = workbook.Sheets.Item(1)
-        worksheet.Cells.Item(row, column) = content
-
-        ' This is shown before saving, so it does not confirm that the file was written.
-        MessageBox.Show(content & " written to " & filename & " in Cell " & row & "/" & column, "Cell entry")
-
-        'Save changes
-        xlApp.DefaultFilePath = Path.GetDirectoryName(filename)
         Dim resultfile As String = ""
-
         Try
+            xlApp = New Excel.Application
+            xlApp.AlertBeforeOverwriting = False
+            xlApp.Visible = False
+            ' Add opens a new workbook that uses the file as a template, so Save writes a different
+            ' file, which is then moved over the original.
+            workbook = xlApp.Workbooks.Add(filename)
+            worksheet = workbook.Sheets.Item(1)
+            worksheet.Cells.Item(row, column) = content
+
+            ' This is shown before saving, so it does not confirm that the file was written.
+            MessageBox.Show(content & " written to " & filename & " in Cell " & row & "/" & column, "Cell entry")
+
+            'Save changes
+            xlApp.DefaultFilePath = Path.GetDirectoryName(filename)
             workbook.Save()
             If workbook.Saved Then
                 resultfile = workbook.FullName
@@ -80,6 +79,10 @@ Public Class write_excel_cell
                 File.Move(resultfile, filename)
             End If
         Catch ex As Exception
+            If resultfile = "" AndAlso xlApp IsNot Nothing Then
+                If workbook IsNot Nothing Then workbook.Close(False)
+                xlApp.Quit()
+            End If
             If File.Exists(resultfile) Then
                 File.Delete(resultfile)
             End If

@@ -75,11 +75,13 @@ Public Class WriteCellTests
     End Sub
 
     <Fact>
-    Public Sub A_failed_save_shows_its_box_and_keeps_the_file()
+    Public Sub A_failed_open_or_save_shows_its_box_and_keeps_the_file()
         Dim before As Byte() = File.ReadAllBytes(book)
         Directory.CreateDirectory(Path.Combine(folder, "book1.xlsx"))
         Assert.Equal({"Cell entry", "An Error occured while saving"}, boxes(Sub() start.Main({book, "2", "3", "1"})))
         Assert.Equal(before, File.ReadAllBytes(book))
+        File.WriteAllText(book, "text")
+        Assert.Equal({"An Error occured while saving"}, boxes(Sub() start.Main({book, "2", "3", "1"})))
     End Sub
 
     <Fact>

@@ -1,6 +1,5 @@
-' Stand-in for Microsoft Excel's interop assembly (namespace Microsoft.Office.Interop.Excel, the project's
-' root namespace): there is no Excel and no COM here, so it reads and writes .xlsx/.xlsm workbooks through
-' ClosedXML. It holds only the members that excel_write calls.
+' Stand-in for Excel's interop assembly: there is no Excel and no COM here, so it reads and writes
+' workbooks through ClosedXML. It holds only the members that excel_write calls.
 
 Public Class Application
     Public Property AlertBeforeOverwriting As Boolean
@@ -20,7 +19,7 @@ Public Class Workbooks
         Me.app = app
     End Sub
 
-    ' Opens the template as a new, unsaved workbook, named as Excel names one: the template's name and a number.
+    ' Opens the template as a new workbook, named after it and a number.
     Public Function Add(ByVal Template As Object) As Workbook
         added += 1
         Return New Workbook(app, CStr(Template), Path.GetFileNameWithoutExtension(CStr(Template)) & added)
@@ -45,7 +44,7 @@ Public Class Workbook
         _FullName = name
     End Sub
 
-    ' A workbook that was never saved goes into DefaultFilePath under its name.
+    ' A new workbook is saved into DefaultFilePath.
     Public Sub Save()
         Dim target As String = Path.Combine(app.DefaultFilePath, name & extension)
         book.SaveAs(target)
@@ -53,7 +52,7 @@ Public Class Workbook
         _Saved = True
     End Sub
 
-    Public Sub Close()
+    Public Sub Close(Optional ByVal SaveChanges As Object = Nothing)
         book.Dispose()
     End Sub
 End Class
@@ -85,7 +84,7 @@ Public Class Range
         Me.sheet = sheet
     End Sub
 
-    ' As in a cell typed into Excel, text that reads as a number is stored as one.
+    ' Text that reads as a number is stored as one, as Excel does.
     Public WriteOnly Property Item(ByVal RowIndex As Object, ByVal ColumnIndex As Object) As Object
         Set(ByVal value As Object)
             Dim cell As IXLCell = sheet.Cell(CInt(RowIndex), CInt(ColumnIndex))
