@@ -99,6 +99,8 @@ Public Class write_excel_cell
             Return Reflection.Assembly.Load(My.Resources.Microsoft_Office_Interop_Excel)
         ElseIf x = args.Name.StartsWith("office, ") Then
             Return Reflection.Assembly.Load(My.Resources.Office)
+        ElseIf args.Name.Contains(".resources, ") Then
+            Return Nothing
         Else
             MessageBox.Show("Could not load " & args.Name)
             Return Nothing
