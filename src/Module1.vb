@@ -92,12 +92,10 @@ Public Class write_excel_cell
     End Sub
 
     Protected Function resolver(ByVal sender As Object, ByVal args As ResolveEventArgs) As Reflection.Assembly
-        Dim x As Boolean = True
-        ' Comparing with x only tests StartsWith, and the trailing ", " matches that exact simple
-        ' name only.
-        If x = args.Name.StartsWith("Microsoft.Office.Interop.Excel, ") Then
+        ' The trailing ", " matches that exact simple name only.
+        If args.Name.StartsWith("Microsoft.Office.Interop.Excel, ") Then
             Return Reflection.Assembly.Load(My.Resources.Microsoft_Office_Interop_Excel)
-        ElseIf x = args.Name.StartsWith("office, ") Then
+        ElseIf args.Name.StartsWith("office, ") Then
             Return Reflection.Assembly.Load(My.Resources.Office)
         ElseIf args.Name.Contains(".resources, ") Then
             Return Nothing
