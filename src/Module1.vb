@@ -106,7 +106,6 @@ Public Class write_excel_cell
     End Function
 
     Protected Function loaded(ByVal sender As Object, ByVal args As AssemblyLoadEventArgs) As Reflection.Assembly
-        Dim temp As String = args.LoadedAssembly.FullName
         Return Nothing
     End Function
 
